@@ -44,7 +44,7 @@ Public Class VALRETIATool
         Return InitializeToolEx(Language, SEApplication, "")
     End Function
 
-    Public Function InitializeToolEx(ByVal Language As String, ByRef SEAppl As Object, ByVal GlobalPath As String) As Boolean
+    Public Function InitializeToolEx(ByVal Language As String, ByRef SEAppl As Object, ByVal GlobalPath As String) As Boolean Implements Global.VALRETIATool.VALRETIAToolInterfaces1.IPBUTool.InitializeToolEx
         Dim RC As Integer
         Dim FehlerGefunden As Boolean = False
         Try
@@ -121,11 +121,6 @@ Public Class VALRETIATool
                     ShowLangFileError(RC, SubKeyTrim & ".CmdIcon", FehlerGefunden)
                     Me.m_CommandStyles(Idx) = m_Nls.GetNLInt(SubKeyTrim & ".CmdStyle", RC)
                     ShowLangFileError(RC, SubKeyTrim & ".CmdStyle", FehlerGefunden)
-                    ' Jetzt nicht ganz korrekt.
-                    If FehlerGefunden Then
-                        MsgBox("Correct errors in language file: " & m_Nls.LangFilePath & "\" & m_Nls.LangFileName)
-                        FehlerGefunden = False
-                    End If
                     Dim SplitText() As String = Nothing
                     ' Macros are matched to commands by position. When there are fewer macro
                     ' entries than commands, the command keeps the default False from ReDim and
@@ -139,7 +134,7 @@ Public Class VALRETIATool
                             ' Only the first field must name an existing file. The second field is
                             ' appended unchecked and the rest is ignored, so "a.mac;x;y" yields
                             ' "a.mac" & vbLf & "x".
-                            If IO.File.Exists(SplitText(0)) Then
+                            If System.IO.File.Exists(SplitText(0)) Then
                                 DoText = SplitText(0)
                                 If SplitText.Length > 1 Then
                                     DoText &= vbLf & SplitText(1)
@@ -159,6 +154,9 @@ Public Class VALRETIATool
                     Idx += 1
                 End If
             Next
+            If FehlerGefunden Then
+                MsgBox("Correct errors in language file: " & m_Nls.LangFilePath & "\" & m_Nls.LangFileName)
+            End If
         Else
             Return False
         End If
