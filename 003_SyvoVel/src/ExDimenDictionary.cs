@@ -47,7 +47,7 @@ namespace SyvoVel
                 object Value = null;
 
                 // If this lookup fails, SEClassesFile stays empty and reading continues.
-                PartDoc.Application.GetGlobalParameter(ApplicationGlobalConstants.igStandardFilesDirectory, ref Value);
+                PartDoc.Application.GetGlobalParameter(ApplicationGlobalConstants.seGlobalStringSystemClasses, ref Value);
                 SEClassesFile = Value.ToString();
             }
             catch { }

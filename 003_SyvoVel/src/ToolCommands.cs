@@ -27,6 +27,26 @@ namespace SyvoVel
             }
         }
 
+        // --- Ein Kommando wird gestartet
+        public void StartCommand(int CmdID)
+        {
+            if (m_SEAppl == null)
+            {
+                m_CommandID = -1;
+                return;
+            }
+            m_CommandID = CmdID;
+
+            // Kommando erzeugen und seine Ereignisse mit den Cmd_-Methoden verbinden
+            m_SECommand = m_SEAppl.CreateCommand(2);
+            m_CommandEvents = (SolidEdgeFramework_VALRETIA.ISECommandEvents_Event)m_SECommand;
+            m_CommandEvents.Activate += Cmd_Activate;
+            m_CommandEvents.Deactivate += Cmd_Deactivate;
+            m_CommandEvents.Terminate += Cmd_Terminate;
+
+            m_SECommand.Start();
+        }
+
         // --- Ein Kommando wird beendet
 		public void TerminateCommand()
 		{

@@ -151,7 +151,7 @@ namespace SyvoVel
 
         private void buttonZurück_Click(object sender, System.EventArgs e)
         {
-            System.Windows.Forms.Form.ActiveForm.Visible = true;
+            this.Visible = true;
             Aus();
         }
 
@@ -376,11 +376,11 @@ namespace SyvoVel
         }
 
         /// <summary>
-        /// Closes whichever form is active at this moment, which need not be this one.
+        /// Closes this dialog.
         /// </summary>
-        private static void Aus()
+        private void Aus()
         {
-            System.Windows.Forms.Form.ActiveForm.Close();
+            this.Close();
         }
 
         /// <summary>

@@ -365,7 +365,7 @@ Public Class VALRETIATool
     Public Function GetHelpFile(ByVal i As Short) As String Implements IPBUTool.GetHelpFile
         GetHelpFile = _HelpFile
     End Function
-    Public Sub SetHelpFile(ByVal HelpFile As String)
+    Public Sub SetHelpFile(ByVal HelpFile As String) Implements IPBUTool.SetHelpFile
         _HelpFile = HelpFile
         ' Before initialization the file is only stored; StartCommand passes it on later.
         If _IsInitialized Then

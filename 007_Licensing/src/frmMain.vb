@@ -63,7 +63,7 @@ Public Class frmMain
         txtGlobalPref.Text = GlobalPreferencePath
 
         ' Without a remembered folder the dialog starts in My Documents.
-        LastOpenDir = Registry.GetValue(REG_KEY_USER_TOOLS_BASE, REG_VAL_LICFILEPATH, "").ToString()
+        LastOpenDir = CStr(Registry.GetValue(REG_KEY_USER_TOOLS_BASE, REG_VAL_LICFILEPATH, ""))
         If LastOpenDir = "" Then
             LastOpenDir = My.Computer.FileSystem.SpecialDirectories.MyDocuments
         End If

@@ -45,7 +45,7 @@ namespace LicenseCommandVB {
                     } else {
                         myTools.GetPBUSETools(null, strCultureName, null, false, false, "");
                         if (!string.IsNullOrEmpty(myTools.ToolErrors)) {
-                            System.Console.WriteLine("Errors while loading VALRETIA SE Tools\r\n" + ErrMsg);
+                            System.Console.WriteLine("Errors while loading VALRETIA SE Tools\r\n" + myTools.ToolErrors);
                         }
                     }
                 } else {
@@ -390,6 +390,11 @@ namespace LicenseCommandVB.My.Resources {
 }
 
 namespace LicenseCommandVB.My {
+
+    internal static class MyProject {
+        internal static readonly global::Microsoft.VisualBasic.ApplicationServices.ConsoleApplicationBase Application = new global::Microsoft.VisualBasic.ApplicationServices.ConsoleApplicationBase();
+        internal static readonly global::Microsoft.VisualBasic.Devices.Computer Computer = new global::Microsoft.VisualBasic.Devices.Computer();
+    }
 
     [global::System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Editors.SettingsDesigner.SettingsSingleFileGenerator", "10.0.0.0")]
     [global::System.ComponentModel.EditorBrowsableAttribute(global::System.ComponentModel.EditorBrowsableState.Advanced)]

@@ -72,6 +72,7 @@ namespace ToolHost
             V0.IPBUTool tool0 = tool as V0.IPBUTool;
             bool ok = tool1 != null ? tool1.InitializeToolEx(language, ref appObject, prefs) : tool0.InitializeTool(language, ref appObject);
             Console.WriteLine("Interface version {0}, initialized: {1}", tool1 != null ? 1 : 0, ok);
+            if (!ok) return 1;  // a host uses no tool that failed to initialize
 
             int count = tool1 != null ? tool1.GetCommandCount() : tool0.GetCommandCount();
             Console.WriteLine("Commands: " + count);
