@@ -138,11 +138,12 @@ namespace VALRETIA.SolidEdge
         }
 
         /// <summary>
-        /// Draws the table on the sheet: the table's layer is made active (added when missing) while
-        /// drawing, the layer active before comes back afterwards.
+        /// Draws the table on the sheet in place of the one drawn there before: the table's layer is
+        /// made active (added when missing) while drawing, the layer active before comes back afterwards.
         /// </summary>
         public void DrawTable(Sheet ThisSheet)
         {
+            DeleteTable(ThisSheet);
             Layers layers = ThisSheet.Layers;
             Layer oldLayer = layers.ActiveLayer;
             Layer tableLayer = null;
