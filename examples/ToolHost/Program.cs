@@ -24,6 +24,19 @@ namespace ToolHost
         [STAThread]
         private static int Main(string[] args)
         {
+            // Solid Edge is no .NET program, so its tools see no entry assembly (VB's My.Application.Info
+            // then names the tool's own folder). The tool runs in an application domain of its own, as there.
+            AppDomain toolDomain = AppDomain.CreateDomain("Tool", null, AppDomain.CurrentDomain.SetupInformation);
+            return ((Runner)toolDomain.CreateInstanceAndUnwrap(typeof(Runner).Assembly.FullName, typeof(Runner).FullName)).Run(args);
+        }
+
+        private sealed class Runner : MarshalByRefObject
+        {
+            public int Run(string[] args) => Host(args);
+        }
+
+        private static int Host(string[] args)
+        {
             if (args.Length < 3)
             {
                 Console.Error.WriteLine("usage: ToolHost <tool.dll> <document file | -> <command index> [language] [preference folder]");
