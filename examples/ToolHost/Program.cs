@@ -137,6 +137,8 @@ namespace ToolHost
                     foreach (Form f in Application.OpenForms.Cast<Form>().ToArray()) f.Close();
                     if (app.RunningCommand != null) app.RunningCommand.Done = true;
                 }
+                // Once the user has closed every window of the tool, the host ends its command (Esc in Solid Edge).
+                if (timer.Tag != null && app.RunningCommand != null && Application.OpenForms.Count == 0) app.RunningCommand.Done = true;
                 if (timer.Tag != null && app.RunningCommand == null && Application.OpenForms.Cast<Form>().All(f => !f.Visible))
                 {
                     timer.Stop();
