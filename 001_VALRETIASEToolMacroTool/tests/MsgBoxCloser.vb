@@ -1,5 +1,4 @@
 Imports System.Reflection
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Schließt im Test jede Meldung (MsgBox) selbst, sobald sie offen ist, und merkt sich

@@ -1,5 +1,4 @@
 Imports SolidEdgeFramework_VALRETIA
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Ergebnis der Befehlsschritte: weiter (Befehl bleibt aktiv) oder abbrechen (Befehl endet).

@@ -1,6 +1,5 @@
 Imports System.Globalization
 Imports System.Reflection
-Imports VALRETIA.SolidEdge
 Imports SolidEdgeDraft_VALRETIA
 
 ''' <summary>

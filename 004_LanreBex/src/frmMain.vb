@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Dialog des Befehls Tabelleneigenschaften: zeigt die Blattinformation (TolTabelle.GetDraftInfo)

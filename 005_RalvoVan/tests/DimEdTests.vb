@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports System.Xml.Serialization
 Imports VALRETIATool.VALRETIAToolInterfaces
 Imports SE = SolidEdgeFramework_VALRETIA
