@@ -77,19 +77,19 @@ Public Class VALRETIATool
         InitToolOptions(_ToolOptions)
 
         _CommandTexts(0) = _Nls.GetNLString("Cmd1.CmdText", RC)
-        ShowLangFileError(RC, "Cmd1.CmdText", ForceDisable)
+        VALRETIAToolInfo.ShowLangFileError(RC, "Cmd1.CmdText", ForceDisable)
 
         _CommandDescriptions(0) = _Nls.GetNLString("Cmd1.CmdDesc", RC)
-        ShowLangFileError(RC, "Cmd1.CmdDesc", ForceDisable)
+        VALRETIAToolInfo.ShowLangFileError(RC, "Cmd1.CmdDesc", ForceDisable)
 
         _CommandGroups(0) = _Nls.GetNLString("Cmd1.CmdGroup", RC)
-        ShowLangFileError(RC, "Cmd1.CmdGroup", ForceDisable)
+        VALRETIAToolInfo.ShowLangFileError(RC, "Cmd1.CmdGroup", ForceDisable)
 
         _CommandIcons(0) = _Nls.GetNLString("Cmd1.CmdIcon", RC)
-        ShowLangFileError(RC, "Cmd1.CmdIcon", ForceDisable)
+        VALRETIAToolInfo.ShowLangFileError(RC, "Cmd1.CmdIcon", ForceDisable)
 
         _CommandStyles(0) = _Nls.GetNLInt("Cmd1.CmdStyle", RC)
-        ShowLangFileError(RC, "Cmd1.CmdStyle", ForceDisable)
+        VALRETIAToolInfo.ShowLangFileError(RC, "Cmd1.CmdStyle", ForceDisable)
 
         ' Bemaßungen werden im Part und synchronen Part (wie CamMod) und in der Zeichnung (wie ClsTab) bearbeitet.
         ' Klein geschrieben, weil GetEnvironmentCommands klein geschrieben vergleicht.
@@ -239,24 +239,6 @@ Public Class VALRETIATool
         Return _Nls.Language
 
     End Function
-
-    Private Sub ShowLangFileError(ByVal RC As Integer, ByVal Tip As String, ByRef FoundError As Boolean)
-
-        Dim ErrStr As String = ""
-
-        If RC <> 0 Then
-            If RC = 1 Then
-                ErrStr = "Key: " & Tip & " not found"
-            ElseIf RC = 2 Then
-                ErrStr = "Substitute error: " & Tip
-            ElseIf RC = 3 Then
-                ErrStr = "Value error: " & Tip
-            End If
-            MsgBox(ErrStr, MsgBoxStyle.Exclamation, MY_NAME)
-            FoundError = True
-        End If
-
-    End Sub
 
 #End Region
 

@@ -118,7 +118,7 @@ Public Class VALRETIAToolInfo
     ''' Maps lookup codes to messages: 1 missing key, 2 substitute error, 3 value error. Any nonzero
     ''' code sets FoundError. A code above 3 shows an empty message.
     ''' </summary>
-    Private Sub ShowLangFileError(ByVal RC As Integer, ByVal Tip As String, ByRef FoundError As Boolean)
+    Friend Shared Sub ShowLangFileError(ByVal RC As Integer, ByVal Tip As String, ByRef FoundError As Boolean)
 
         Dim ErrStr As String = ""
 
