@@ -32,6 +32,10 @@ Public Class FrameworkTests
         Assert.Equal(GC.PointPositionLine.LineOn, Origin.PointPositonToVectorPoint(New Point2D(5, 0), New Point2D(1, 0)))
         Assert.Equal(5.0, Origin.DistanceBetweenPoints(New Point2D(3, 4)), 9)
         Assert.Equal(3.0, New Point3D(0, 0, 0).DistanceBetweenPoints(New Point3D(1, 2, 2)), 9)
+        ' Parameter auf der Strecke von Q nach R, in beiden Richtungen von Q aus gemessen
+        Assert.Equal(0.75, New Point2D(3, 0.75).ParameterOfPointOnLineFromPointToPoint(New Point2D(0, 0), New Point2D(4, 1)), 9)
+        Assert.Equal(0.75, New Point2D(1, 0.25).ParameterOfPointOnLineFromPointToPoint(New Point2D(4, 1), New Point2D(0, 0)), 9)
+        Assert.Equal(-1.0, New Point2D(5, 1.25).ParameterOfPointOnLineFromPointToPoint(New Point2D(4, 1), New Point2D(0, 0)))
         Assert.True(New Point3D(1, 0, 0).Cross(New Point3D(0, 1, 0)) = New Point3D(0, 0, 1))
 
         ' Linien: y = 1 und x = 2 schneiden sich in (2,1); Abstand von (3,4) zu y = 1 ist 3
@@ -89,7 +93,9 @@ Public Class FrameworkTests
     <Fact>
     Public Sub Logging_LevelsAndIndentsToTextFile()
         Dim LogFile As String = Path.Combine(NewTempDir(), "test.log")
-        Dim Log As New VALRETIA.Framework.IO.Logging()
+        Dim Log As New VALRETIA.Framework.IO.Logging(VALRETIA.Framework.IO.Logging.LogMethod.LogDebugOnly)
+        Log.LoggingMethod = VALRETIA.Framework.IO.Logging.LogMethod.LogToTextfile
+        Assert.Equal(VALRETIA.Framework.IO.Logging.LogMethod.LogToTextfile, Log.LoggingMethod)
         Log.LoggingFilename = LogFile
         Log.LoggingLevelMax = 5000
         Log.LoggingIndentString = "."
@@ -199,6 +205,10 @@ Public Class FrameworkTests
                 Mine.Caption = "Geändert"
                 First.SaveMyUserChanges()
                 Assert.Equal("", First.LastError)
+                If OptType = ProgramOptions.OptTypePrivate.ConfigFile Then
+                    ' die Datei gibt die Kodierung an, in der sie geschrieben ist
+                    Call New System.Xml.XmlDocument().Load(Path.Combine(Dir, GetType(TestUserOptions).FullName & ".xml"))
+                End If
 
                 Dim Second As New ProgramOptions
                 Second.PrivateOptType = OptType

@@ -205,7 +205,7 @@ Namespace Config
             mLastError = ""
             For Each Opt As Object In mPrivateOptions
                 Try
-                    Dim Xml As New System.IO.StringWriter
+                    Dim Xml As New Utf8StringWriter
                     Call New XmlSerializer(Opt.GetType).Serialize(Xml, Opt)
                     WritePrivateXml(Opt.GetType, Xml.ToString)
                 Catch ex As Exception
@@ -254,6 +254,16 @@ Namespace Config
             System.IO.Directory.CreateDirectory(mPrivatePath)
             System.IO.File.WriteAllText(PrivateFile(OptType), Xml, System.Text.Encoding.UTF8)
         End Sub
+
+        ' Die Datei wird als UTF-8 geschrieben, also muss der XML-Text auch UTF-8 angeben
+        Private Class Utf8StringWriter
+            Inherits System.IO.StringWriter
+            Public Overrides ReadOnly Property Encoding As System.Text.Encoding
+                Get
+                    Return System.Text.Encoding.UTF8
+                End Get
+            End Property
+        End Class
 
         Private Shared Function MessageOf(ByVal ex As Exception) As String
             If ex.InnerException IsNot Nothing Then Return ex.Message & " " & ex.InnerException.Message

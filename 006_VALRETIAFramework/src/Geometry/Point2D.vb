@@ -247,7 +247,7 @@ Public Class Point2D
             End If
         Else
             If (a1 - ar >= 0) And (aq - a1 >= 0) Then
-                Return (ar - a1) / dl
+                Return (a1 - aq) / dl
             ElseIf ar - a1 < 0 Then
                 Return -1
             Else

@@ -78,6 +78,7 @@ Namespace IO
                 ' LoggingFilename after this property.
                 Select Case Value
                     Case LogMethod.LogToTextfile
+                        mLogMethod = LogMethod.LogToTextfile
                         mLogFileName = ""
                     Case Else
                         mLogMethod = LogMethod.LogToTextfile
