@@ -8,13 +8,14 @@ namespace VALRETIA.SolidEdge.Basic
     /// </summary>
     public class DimTolList
     {
-        /// <summary>Orders by value; equal values count as greater, so equal keys can be added.</summary>
+        /// <summary>Orders by value; of equal values the entry already in the list (x) counts as the
+        /// smaller one, so equal keys can be added and go after it.</summary>
         private class ValueComparer : IComparer<double>
         {
             public int Compare(double x, double y)
             {
                 int result = x.CompareTo(y);
-                return result == 0 ? 1 : result;
+                return result == 0 ? -1 : result;
             }
         }
 

@@ -472,6 +472,7 @@ _FehlerAnzeigen:
                             TolList.Add(di)
                             If di IsNot Nothing AndAlso di.HasHoleShaftClass Then
                                 di = New VALRETIA.SolidEdge.Basic.SEDimTolInfo(dim1, True, VALRETIA.SolidEdge.Basic.SEDimTolInfo.ToleranceClassReadMode.ReadEquivalent)
+                                TolList.Add(di)
                             End If
                         End If
 
@@ -481,6 +482,7 @@ _FehlerAnzeigen:
                             TolList.Add(di)
                             If di IsNot Nothing AndAlso di.HasHoleShaftClass Then
                                 di = New VALRETIA.SolidEdge.Basic.SEDimTolInfo(dim1, True, VALRETIA.SolidEdge.Basic.SEDimTolInfo.ToleranceClassReadMode.ReadEquivalent)
+                                TolList.Add(di)
                             End If
                         End If
                     Case TolTableProperties.DimFilterConstants.OnlyTolerances

@@ -119,16 +119,19 @@ Public Class ClsTabTests
 
         Dim Blatt1 As Sheet = Sheet("Blatt1")
         Dim Texts As List(Of String) = TableTexts(Blatt1)
-        ' Kopf der Tabellenform Abmaße und Grenzmaße, drei tolerierte Maße (das 50er nicht)
+        ' Kopf der Tabellenform Abmaße und Grenzmaße, die tolerierten Maße (das 50er nicht): die
+        ' Passung H7/g6 gibt zwei Zeilen, gleich große Maße bleiben in ihrer Reihenfolge
         Assert.Contains("Maß", Texts)
         Assert.Contains("Abmaße", Texts)
         Assert.Contains("Grenzmaße", Texts)
         Assert.DoesNotContain("Höchstmaß", Texts)
-        Assert.Equal({"16 g6", "25 ", "40 H7"}, RowTexts())
+        Assert.Equal({"16 g6", "16 H7", "25 ", "40 H7", "40 g6"}, RowTexts())
         Assert.Contains("+0.100", Texts)
         Assert.Contains("-0.100", Texts)
         Assert.Contains("40.025", Texts)     ' Höchstmaß 40 H7
         Assert.Contains("15.983", Texts)     ' Mindestmaß 16 g6
+        Assert.Contains("-0.025", Texts)     ' unteres Abmaß 40 g6 (Welle der Passung)
+        Assert.Contains("39.991", Texts)     ' Höchstmaß 40 g6
         Assert.DoesNotContain(Texts, Function(t) t.StartsWith("50"))
 
         ' oben rechts: 15 mm vom Rand, eine Zeilenhöhe tiefer (ClsTab.xml)
@@ -150,7 +153,7 @@ Public Class ClsTabTests
         InitTool()
         StoreOnSheet(Sub(p) p.Filter = LanreBex.TolTableProperties.DimFilterConstants.OnlyClasses)
         StartCommand(0)
-        Assert.Equal({"16 g6", "40 H7"}, RowTexts())
+        Assert.Equal({"16 g6", "16 H7", "40 H7", "40 g6"}, RowTexts())
 
         StoreOnSheet(Sub(p) p.Filter = LanreBex.TolTableProperties.DimFilterConstants.OnlyTolerances)
         StartCommand(0)
@@ -159,13 +162,13 @@ Public Class ClsTabTests
         ' absteigend, oben: größtes Maß zuerst; unten kehrt sich die Reihenfolge um
         StoreOnSheet(Sub(p) p.SortAscending = False)
         StartCommand(0)
-        Assert.Equal({"40 H7", "25 ", "16 g6"}, RowTexts())
+        Assert.Equal({"40 g6", "40 H7", "25 ", "16 H7", "16 g6"}, RowTexts())
         StoreOnSheet(Sub(p)
                          p.SortAscending = False
                          p.SelectPos = LanreBex.TolTableProperties.TablePosition.BottomLeft
                      End Sub)
         StartCommand(0)
-        Assert.Equal({"16 g6", "25 ", "40 H7"}, RowTexts())
+        Assert.Equal({"16 g6", "16 H7", "25 ", "40 H7", "40 g6"}, RowTexts())
     End Sub
 
     <Fact>
