@@ -187,6 +187,7 @@ namespace SyvoVel
                 catch (System.Exception excep)
                 {
                     MessageBox.Show("Datei kann nicht gelöscht werden\n" + org_fullname + "\n" + excep.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+                    this.Visible = true;
                     return;
                 }
             }
@@ -210,11 +211,13 @@ namespace SyvoVel
                     catch (System.Exception exc)
                     {
                         MessageBox.Show("Datei kann nicht gelöscht werden\n" + new_FullName + "\n" + exc.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+                        this.Visible = true;
                         return;
                     }
                 }
                 else
                 {
+                    this.Visible = true;
                     return;
                 }
             }

@@ -110,14 +110,16 @@ namespace SyvoVel.Tests
                 Assert.Contains("Comments=CAM Modell", File.ReadAllLines(target));
                 Assert.Empty(boxes.Seen);
 
-                // an existing target: "No" keeps it, "Yes" replaces it
+                // an existing target: "No" keeps it and returns to the dialog, "Yes" replaces it
                 File.WriteAllText(target, "alt");
                 Action<frmSave> again = f =>
                 {
                     Ui.Get<TextBox>(f, "tbxOutPath").Text = other;
                     Ui.Get<Button>(f, "buttonSaveCAMPart").PerformClick();
                 };
-                Assert.True(Export(form, again));
+                bool backInDialog = false;
+                Assert.True(Export(form, f => { again(f); backInDialog = f.Visible && f.Enabled; }));
+                Assert.True(backInDialog);
                 Assert.Equal("Error: Soll die vorhandene Datei überschrieben werden\n" + target + "\n", boxes.Seen.Single().Replace('\\', '/'));
                 Assert.Equal("alt", File.ReadAllText(target));
                 boxes.Answer = DialogResult.Yes;
