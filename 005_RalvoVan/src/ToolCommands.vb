@@ -79,8 +79,8 @@ Class ToolCommands
 #Region "Command Events..."
 
     ''' <summary>
-    ''' The form is reused across activations and only created when missing. Errors are shown in a
-    ''' message box instead of leaving the handler.
+    ''' The form is reused across activations and only created when missing; a new form takes its
+    ''' floating or docked mode. Errors are shown in a message box instead of leaving the handler.
     ''' </summary>
     Private Sub Cmd_Activate() Handles m_SECommand.Activate
 
@@ -89,6 +89,7 @@ Class ToolCommands
                 Case ToolPrivateProperties.FormTypes.GroupsForm
                     If m_GForm Is Nothing Then
                         m_GForm = New frmMainGroups
+                        SetFormMode(m_GForm, SEApplication, False, ToolOptions.GetPrivateOptionByType(GetType(ToolPrivateProperties)).FormFloating, 0, 0)
                     End If
                     m_GForm.SECmd = m_SECommand
                     m_IsDeactivated = False
@@ -96,6 +97,7 @@ Class ToolCommands
                 Case Else
                     If m_CForm Is Nothing Then
                         m_CForm = New frmMain
+                        SetFormMode(m_CForm, SEApplication, False, ToolOptions.GetPrivateOptionByType(GetType(ToolPrivateProperties)).FormFloating, 0, 0)
                     End If
                     m_CForm.SECmd = m_SECommand
                     m_IsDeactivated = False

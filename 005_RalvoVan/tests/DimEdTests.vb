@@ -102,6 +102,8 @@ Public Class DimEdTests
         Dim Frm As Form = StartTool("de-DE")
         Assert.IsType(Of RalvoVan.frmMain)(Frm)
         Assert.True(Frm.Visible)
+        ' schwebend (Vorgabe), keine Position gespeichert: Vorgabeposition auf dem Bildschirm
+        Assert.Equal(New Drawing.Point(RalvoVan.FORM_DEF_X, RalvoVan.FORM_DEF_Y), Frm.Location)
         _Tool.TerminateTool()
 
         ' Optionsdatei, wie InitToolOptions sie ablegt
@@ -155,7 +157,10 @@ Public Class DimEdTests
         Opt.FormFloating = False
         _Tool.TerminateTool()
 
-        Assert.IsType(Of RalvoVan.frmMainGroups)(StartTool("de-DE"))
+        ' angedockt, ohne Solid-Edge-Fenster (hWnd 0): ebenfalls die Vorgabeposition
+        Dim Frm As Form = StartTool("de-DE")
+        Assert.IsType(Of RalvoVan.frmMainGroups)(Frm)
+        Assert.Equal(New Drawing.Point(RalvoVan.FORM_DEF_X, RalvoVan.FORM_DEF_Y), Frm.Location)
         Opt = RalvoVan.VALRETIATool.ToolOptions.GetPrivateOptionByType(GetType(RalvoVan.ToolPrivateProperties))
         Assert.False(Opt.FormFloating)
     End Sub
