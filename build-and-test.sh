@@ -9,6 +9,7 @@ if [ -z "${DISPLAY:-}" ] && command -v Xvfb >/dev/null; then
   Xvfb :77 -screen 0 1280x1024x24 >/dev/null 2>&1 &
   trap "kill $! 2>/dev/null" EXIT
   export DISPLAY=:77
+  sleep 2
 fi
 dotnet build VALRETIA.sln || exit 1
 log=$(mktemp)

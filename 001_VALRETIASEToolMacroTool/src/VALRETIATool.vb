@@ -108,6 +108,7 @@ Public Class VALRETIATool
                 SubKeyTrim = SubKey.Trim
                 If SubKeyTrim = "" Then
                     Me.m_CommandEnabled(Idx) = False
+                    Idx += 1
                 Else
                     Me.m_CommandTexts(Idx) = m_Nls.GetNLString(SubKeyTrim & ".CmdText", RC)
                     ShowLangFileError(RC, SubKeyTrim & ".CmdText", FehlerGefunden)

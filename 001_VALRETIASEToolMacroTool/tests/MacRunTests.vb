@@ -64,6 +64,13 @@ Public Class MacRunTests
         ' Kein Makroeintrag: Statustext unverändert, gesperrt
         Assert.Equal("Checks the dimensions of the active document", Tool.GetCommandStatusBar(2))
         Assert.Equal(0, Tool.GetUpdatedUICommand(2))
+
+        ' Leerer Eintrag: seine Stelle bleibt gesperrt, die folgenden Befehle und Makros behalten ihre Stelle
+        WritePrefs(Dir, {"Macro1", " ", "Macro3"}, {Macro1, "", Macro1}, {})
+        Tool = New MacRunTool
+        Assert.True(Init(Tool, "en-US", Dir, Messages))
+        Assert.Equal({"Parts list", Nothing, "Check sizes"}, {Tool.GetCommandText(0), Tool.GetCommandText(1), Tool.GetCommandText(2)})
+        Assert.Equal({1, 0, 1}, {Tool.GetUpdatedUICommand(0), Tool.GetUpdatedUICommand(1), Tool.GetUpdatedUICommand(2)})
     End Sub
 
     <Fact>

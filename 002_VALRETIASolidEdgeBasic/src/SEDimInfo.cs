@@ -91,8 +91,6 @@ namespace VALRETIA.SolidEdge.Basic
                 // Only missing-target, refused and Euclid-error statuses count as errors. Any
                 // other non-driving status is neither driving nor in error.
                 this._DimError = (((SEDim.StatusOfDimension == SolidEdgeFrameworkSupport_VALRETIA.DimStatusConstants.igDimStatusMissingTarget) || (SEDim.StatusOfDimension == SolidEdgeFrameworkSupport_VALRETIA.DimStatusConstants.igDimStatusRefused)) || (SEDim.StatusOfDimension == SolidEdgeFrameworkSupport_VALRETIA.DimStatusConstants.igDimStatusEuclidError));
-                // This applies to ordinate X and Y dimensions as well, since GetAngularFlag
-                // returns true for them.
                 if (this._IsDimAngular)
                 {
                     // Radians to degrees, so 1.5707963267948966 becomes 90.
@@ -120,8 +118,6 @@ namespace VALRETIA.SolidEdge.Basic
             switch (SEDim.DimensionType)
             {
                 case SolidEdgeFrameworkSupport_VALRETIA.DimTypeConstants.igDimAngular:
-                case SolidEdgeFrameworkSupport_VALRETIA.DimTypeConstants.igDimOrdinateXAxis:
-                case SolidEdgeFrameworkSupport_VALRETIA.DimTypeConstants.igDimOrdinateYAxis:
                     return true;
             }
             return false;

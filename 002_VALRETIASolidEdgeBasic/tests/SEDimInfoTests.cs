@@ -91,11 +91,16 @@ namespace VALRETIA.SolidEdge.Basic.Tests
             Dimension angularDim = NewDim(Math.PI / 2, DimDispTypeConstants.igNominal);
             angularDim.DimensionType = DimTypeConstants.igDimAngular;
             SEDimInfo angular = new SEDimInfo(angularDim);
+            Dimension ordinateDim = NewDim(0.025, DimDispTypeConstants.igNominal);
+            ordinateDim.DimensionType = DimTypeConstants.igDimOrdinateXAxis;
+            SEDimInfo ordinate = new SEDimInfo(ordinateDim);
             SEDimInfo fine = new SEDimInfo(NewDim(0.0123456789123, DimDispTypeConstants.igNominal));
 
             Assert.Equal(25.0, length.Value);
             Assert.True(angular.IsAngular);
             Assert.Equal(90.0, angular.Value);
+            Assert.False(ordinate.IsAngular);
+            Assert.Equal(25.0, ordinate.Value);
             Assert.Equal(12.34567891, fine.Value);
 
             Assert.Equal("25.00", length.DimValueString);

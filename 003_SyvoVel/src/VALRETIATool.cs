@@ -200,7 +200,7 @@ namespace SyvoVel
             {
                 // FormToTop(true) is passed only when WindowState equals 1. The command is always
                 // reported enabled.
-                if (m_SEApplication.WindowState == 1)
+                if (m_SEApplication != null && m_SEApplication.WindowState == 1)
                 {
                     m_MyCommand.FormToTop(true);
                 }

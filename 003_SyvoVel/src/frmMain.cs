@@ -345,6 +345,7 @@ namespace SyvoVel {
 			frm.ShowDialog();
 			qRibbonItemShowExport.Enabled = true;
 			ToolBase.ReleaseCOM(frm.SaveSEApp);
+			frm.Dispose();
 			System.Windows.Forms.Application.DoEvents();
 		}
 

@@ -246,6 +246,7 @@ namespace SyvoVel
                 // --- Cancel
                 tbxOutPath.Text = m_PartPath;
             }
+            FolderBrowserV1.Dispose();
         }
 
         /// <summary>

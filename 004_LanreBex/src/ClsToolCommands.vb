@@ -186,6 +186,7 @@ Friend Class ClsToolCommands
                 ' 1 is returned only for a drawing whose working sheet is active; any other sheet
                 ' section gives 0.
                 If oDraftDoc.ActiveSectionType = SheetSectionTypeConstants.igWorkingSection Then
+                    ToolBase.ReleaseCOM(oDraftDoc)
                     Return 1
                 Else
                     ToolBase.ReleaseCOM(oDraftDoc)

@@ -64,7 +64,7 @@ Public Class SELayer
                 _TargetLayerName = ""
             End Try
         End If
-        AnewLayer.Locatable = MakeLocateble
+        If AnewLayer IsNot Nothing Then AnewLayer.Locatable = MakeLocateble
         Layers.Application.DoIdle()
         ReleaseCOM(AnewLayer)
         ReleaseCOM(Layers)
@@ -97,6 +97,8 @@ Public Class SELayer
             Finally
                 ReleaseCOM(ALayer)
             End Try
+        Else
+            ReleaseCOM(ALayer)
         End If
 
         ' The original layer is reactivated only when it is not already the active one.
@@ -140,7 +142,7 @@ Public Class SELayer
     ''' </summary>
     Public Function GetLayerByName(ByRef CurrentSheet As Sheet, ByVal Name As String) As Layer
         Dim Layers As Layers = Nothing
-        Dim tmpName As String, LayerToAct As Layer = Nothing, i As Integer
+        Dim tmpName As String, LayerToAct As Layer = Nothing, i As Integer, ALayer As Layer
 
         LayerToAct = Nothing
         Try
@@ -148,10 +150,12 @@ Public Class SELayer
             If Layers.Count > 0 Then
                 tmpName = LCase(Name)
                 For i = 1 To Layers.Count
-                    If LCase(Layers.Item(i).Name) = tmpName Then
-                        LayerToAct = Layers.Item(i)
+                    ALayer = Layers.Item(i)
+                    If LCase(ALayer.Name) = tmpName Then
+                        LayerToAct = ALayer
                         Exit For
                     End If
+                    ReleaseCOM(ALayer)
                 Next
             End If
         Catch ex As Exception

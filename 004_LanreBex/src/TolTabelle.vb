@@ -198,8 +198,10 @@ Friend Module TolTabelle
         With TCmd.NLS
             Result &= .GetNLString("FormMainTab1.Dimensions", NLSIndex)
 
-            Result &= vbLf & .GetNLString("FormMainTab1.SheetHeight", NLSIndex, {FormatLength(_SheetSetup.SheetHeight)})
-            Result &= vbLf & .GetNLString("FormMainTab1.SheetWidth", NLSIndex, {FormatLength(_SheetSetup.SheetWidth)})
+            If _SheetSetup IsNot Nothing Then
+                Result &= vbLf & .GetNLString("FormMainTab1.SheetHeight", NLSIndex, {FormatLength(_SheetSetup.SheetHeight)})
+                Result &= vbLf & .GetNLString("FormMainTab1.SheetWidth", NLSIndex, {FormatLength(_SheetSetup.SheetWidth)})
+            End If
         End With
 
         Return Result
@@ -730,6 +732,13 @@ _FehlerAnzeigen:
             ' Delete the text box
             TempTextBox.Delete()
         Catch ex As System.Exception
+            ' A failed setting must not leave the measuring text box on the sheet.
+            If TempTextBox IsNot Nothing Then
+                Try
+                    TempTextBox.Delete()
+                Catch
+                End Try
+            End If
         Finally
             ToolBase.ReleaseCOM(TempTextBox)
         End Try

@@ -26,8 +26,8 @@ Public Class VALRETIAToolInfo
         '   This code initializes the NLS object.
         If _Nls Is Nothing Then
             _Nls = New VALRETIA.Framework.Text.NLS
-            _culture = SetMyLanguage(MY_TOOL_DEFAULT_LANGUAGE)
         End If
+        If _culture Is Nothing Then _culture = SetMyLanguage(MY_TOOL_DEFAULT_LANGUAGE)
 
         GetLanguage = _culture
     End Function
@@ -408,8 +408,9 @@ Public Class VALRETIATool
             '              0  disabled
             '              1  enabled
             CommandActivationCode = 1
-            ' When commands are unlocked, InitializeToolEx has created _MyCommands.
-            If _MyCommands.TestActivation = True Then
+            ' When commands are unlocked, InitializeToolEx has created _MyCommands; a TerminateTool
+            ' of any instance clears it again.
+            If _MyCommands IsNot Nothing AndAlso _MyCommands.TestActivation = True Then
                 CommandActivationCode = _MyCommands.GetActivation(i, _SEApplication)
             End If
 

@@ -2,8 +2,8 @@ Imports SolidEdgeFramework_VALRETIA
 
 
 ''' <summary>
-''' Wraps one Solid Edge command. Each event reads the FormType option again to choose between the
-''' groups form and the main form.
+''' Wraps one Solid Edge command. Activate reads the FormType option to choose between the groups
+''' form and the main form; Deactivate and Terminate act on the form that Activate showed.
 ''' </summary>
 Class ToolCommands
 
@@ -12,6 +12,7 @@ Class ToolCommands
     Private WithEvents m_SECommand As Command
     Private m_CForm As frmMain
     Private m_GForm As frmMainGroups
+    Private m_FormType As ToolPrivateProperties.FormTypes
 
     Private m_IsDeactivated As Boolean
 
@@ -85,7 +86,8 @@ Class ToolCommands
     Private Sub Cmd_Activate() Handles m_SECommand.Activate
 
         Try
-            Select Case ToolOptions.GetPrivateOptionByType(GetType(ToolPrivateProperties)).FormType
+            m_FormType = ToolOptions.GetPrivateOptionByType(GetType(ToolPrivateProperties)).FormType
+            Select Case m_FormType
                 Case ToolPrivateProperties.FormTypes.GroupsForm
                     If m_GForm Is Nothing Then
                         m_GForm = New frmMainGroups
@@ -116,7 +118,7 @@ Class ToolCommands
     ''' </summary>
     Private Sub Cmd_Deactivate() Handles m_SECommand.Deactivate
 
-        Select Case ToolOptions.GetPrivateOptionByType(GetType(ToolPrivateProperties)).FormType
+        Select Case m_FormType
             Case ToolPrivateProperties.FormTypes.GroupsForm
                 m_GForm.Hide()
             Case Else
@@ -132,7 +134,7 @@ Class ToolCommands
     ''' </summary>
     Private Sub Cmd_Terminate() Handles m_SECommand.Terminate
 
-        Select Case ToolOptions.GetPrivateOptionByType(GetType(ToolPrivateProperties)).FormType
+        Select Case m_FormType
             Case ToolPrivateProperties.FormTypes.GroupsForm
                 m_GForm.Close()
                 m_GForm.SECmd = Nothing

@@ -141,7 +141,12 @@ Public Class DimEdTests
     <Fact>
     Public Sub CommandDone_ClosesAndDisposesForm()
         Dim Frm As RalvoVan.frmMain = StartTool("de-DE")
-        Frm.SECmd.Done = True
+        ' FormType geändert, während der Befehl läuft: es gilt das gezeigte Formular
+        RalvoVan.VALRETIATool.ToolOptions.GetPrivateOptionByType(GetType(RalvoVan.ToolPrivateProperties)).FormType = RalvoVan.ToolPrivateProperties.FormTypes.GroupsForm
+        Dim Cmd = Frm.SECmd
+        Cmd.RaiseDeactivate()
+        Assert.False(Frm.Visible)
+        Cmd.Done = True
         Assert.True(Frm.IsDisposed)
         Assert.Null(Frm.SECmd)
         Assert.Null(ToolForm)

@@ -47,6 +47,10 @@ Public Class FrameworkTests
         Assert.True(Cut = New Point2D(2, 1))
         Assert.Null(Horizontal.PointIntersectWithLine(New Line2D(New Point2D(0, 3), New Point2D(4, 3))))
         Assert.Equal(3.0, Horizontal.DistanceFromPoint(New Point2D(3, 4)), 9)
+        ' Senkrechte durch einen Punkt der Linie: x = 3
+        Dim Normal As Line2D = Horizontal.PerpendicularLineThroughPoint(New Point2D(3, 1))
+        Assert.Equal(0.0, Normal.DistanceFromPoint(New Point2D(3, 7)), 9)
+        Assert.Equal(1.0, Normal.DistanceFromPoint(New Point2D(4, 1)), 9)
         Dim Implicit As New Line2D()
         Implicit.SetImplicit(New Point2D(0, 2), -2)    ' 2y - 2 = 0 ist dieselbe Linie
         Assert.True(Implicit = Horizontal)
@@ -65,6 +69,10 @@ Public Class FrameworkTests
         Assert.True(Area.IsAreaOutside(New Area2D(10, 0, 12, 5)))   ' nur berührend
         Dim Union As Area2D = Area + New Area2D(8, 3, 12, 9)
         Assert.Equal({0.0, 0.0, 12.0, 9.0}, {Union.XMin, Union.YMin, Union.XMax, Union.YMax})
+        ' eine leere Fläche trägt nichts bei, weder als Summand noch mit AddArea
+        Dim Bounds As Area2D = New Area2D() + New Area2D(2, 3, 4, 5)
+        Bounds.AddArea(New Area2D())
+        Assert.Equal({2.0, 3.0, 4.0, 5.0}, {Bounds.XMin, Bounds.YMin, Bounds.XMax, Bounds.YMax})
         Assert.Equal(50.0, Area.Area)
 
         ' Matrizen
@@ -96,6 +104,9 @@ Public Class FrameworkTests
         Dim Log As New VALRETIA.Framework.IO.Logging(VALRETIA.Framework.IO.Logging.LogMethod.LogDebugOnly)
         Log.LoggingMethod = VALRETIA.Framework.IO.Logging.LogMethod.LogToTextfile
         Assert.Equal(VALRETIA.Framework.IO.Logging.LogMethod.LogToTextfile, Log.LoggingMethod)
+        Dim DebugOnly As New VALRETIA.Framework.IO.Logging(VALRETIA.Framework.IO.Logging.LogMethod.LogToTextfile)
+        DebugOnly.LoggingMethod = VALRETIA.Framework.IO.Logging.LogMethod.LogDebugOnly
+        Assert.Equal(VALRETIA.Framework.IO.Logging.LogMethod.LogDebugOnly, DebugOnly.LoggingMethod)
         Log.LoggingFilename = LogFile
         Log.LoggingLevelMax = 5000
         Log.LoggingIndentString = "."

@@ -13,7 +13,7 @@
 //   [Dimension]                   Name, DisplayName, SystemName, VariableTableName, Formula,
 //                                 Type=<DimTypeConstants name, e.g. igDimDistance>, DisplayType=<DimDispTypeConstants
 //                                 name, e.g. igTolerance>, Status=<DimStatusConstants name, e.g. igDimStatusDriving>,
-//                                 Value (metres, or radians for igDimAngular/igDimOrdinateXAxis/igDimOrdinateYAxis),
+//                                 Value (metres, or radians for igDimAngular),
 //                                 Upper, Lower (tolerance texts, e.g. +0.1 / -0.05), Class (fit symbol, e.g. H7),
 //                                 Hole, Shaft (classes of a hole/shaft fit, e.g. H7 and g6),
 //                                 StandardFit=0|1, Text=<display texts, separated by |>, Style=<style name>,

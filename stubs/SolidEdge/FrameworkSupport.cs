@@ -97,7 +97,7 @@ namespace SolidEdgeFrameworkSupport_VALRETIA
             List<string> texts = new List<string>(DisplayTexts);
             if (texts.Count == 0)
             {
-                bool angular = DimensionType == DimTypeConstants.igDimAngular || DimensionType == DimTypeConstants.igDimOrdinateXAxis || DimensionType == DimTypeConstants.igDimOrdinateYAxis;
+                bool angular = DimensionType == DimTypeConstants.igDimAngular;
                 double shown = angular ? Value * 180.0 / Math.PI : Value * 1000.0;
                 texts.Add(shown.ToString("0.##", System.Globalization.CultureInfo.CurrentCulture));
             }

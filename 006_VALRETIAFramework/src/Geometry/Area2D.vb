@@ -22,7 +22,7 @@ Public Class Area2D
         _XMax = Area.XMax
         _YMin = Area.YMin
         _YMax = Area.YMax
-        _areadefined = True
+        _areadefined = Area._areadefined
 
     End Sub
 
@@ -140,8 +140,7 @@ Public Class Area2D
         Return Not (a = b)
     End Operator
     Public Overloads Shared Operator +(ByVal a As Area2D, ByVal b As Area2D) As Area2D
-        ' The copy keeps a unchanged. If a is undefined, the copy becomes a defined area at (0,0),
-        ' because the copy constructor reads the zero bounds and marks them defined.
+        ' The copy keeps a unchanged. If a is undefined, so is the copy, and the sum is b.
         Dim aRes As New Area2D(a)
         aRes.AddArea(b)
         Return aRes
@@ -156,9 +155,10 @@ Public Class Area2D
     End Sub
 
     ''' <summary>
-    ''' An undefined area passed in adds the point (0,0).
+    ''' An undefined area passed in adds nothing.
     ''' </summary>
     Public Sub AddArea(ByVal a As Area2D)
+        If Not a._areadefined Then Exit Sub
         _AddPoint(a.XMin, a.YMin)
         _AddPoint(a.XMax, a.YMax)
     End Sub

@@ -195,7 +195,8 @@ Public Class Line2D
     End Function
     Public Function PerpendicularLineThroughPoint(ByRef p As Point2D) As Line2D
         Dim pOnLine As Point2D = PointOnLineNearestPoint(p)
-        ' If p is on the line, both points coincide and the new line has a zero direction.
+        ' If p is on the line, both points coincide, so the normal gives the direction.
+        If p = pOnLine Then Return New Line2D(p, p + N)
         Return New Line2D(p, pOnLine)
     End Function
 

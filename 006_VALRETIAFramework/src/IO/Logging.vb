@@ -74,9 +74,11 @@ Namespace IO
                 Return mLogMethod
             End Get
             Set(ByVal Value As LogMethod)
-                ' Either branch leaves the method as LogToTextfile and clears the file name. Set
-                ' LoggingFilename after this property.
+                ' LogDebugOnly is kept; any other value gives LogToTextfile and clears the file
+                ' name. Set LoggingFilename after this property.
                 Select Case Value
+                    Case LogMethod.LogDebugOnly
+                        mLogMethod = LogMethod.LogDebugOnly
                     Case LogMethod.LogToTextfile
                         mLogMethod = LogMethod.LogToTextfile
                         mLogFileName = ""

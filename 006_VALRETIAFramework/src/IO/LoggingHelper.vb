@@ -7,7 +7,7 @@ Namespace IO
             ' "MyApp.log4net.config".
             Dim configStream As System.IO.Stream = asm.GetManifestResourceStream(Convert.ToString(assemblyNamespace & Convert.ToString(".")) & configFileName)
             XmlConfigurator.Configure(configStream)
-            configStream.Close()
+            If configStream IsNot Nothing Then configStream.Close()
         End Sub
     End Class
 End Namespace
