@@ -164,11 +164,11 @@ Public Class VALRETIATool
         ' Jetzt ES INIT
         Dim LocalList As Generic.List(Of EnvCommand) = New Generic.List(Of EnvCommand)
         Dim Catid As System.Guid
-        For Each SollerWert As String In m_ToolOptions.GlobalConfig.ListCommandEnv
-            Dim TmpList As List(Of Integer) = m_ToolOptions.GlobalConfig.GetEnvList(SollerWert, Catid)
+        For Each EnvEntry As String In m_ToolOptions.GlobalConfig.ListCommandEnv
+            Dim TmpList As List(Of Integer) = m_ToolOptions.GlobalConfig.GetEnvList(EnvEntry, Catid)
             If Not TmpList Is Nothing Then
                 Dim NewEnv As EnvCommand = New EnvCommand
-                NewEnv.CmdDefinition = SollerWert
+                NewEnv.CmdDefinition = EnvEntry
                 ' The "B" format gives a braced GUID, lowercased so GetEnvironmentCommands can
                 ' match it against a lowercased argument.
                 NewEnv.EnvCatid = Catid.ToString("B").ToLower
