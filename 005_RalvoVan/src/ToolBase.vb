@@ -166,11 +166,11 @@ Module ToolBase
     Private Sub GetFormScreenPosition(ByRef xPos As Integer, ByRef yPos As Integer)
 
         Dim pt As System.Drawing.Point = New System.Drawing.Point(xPos, yPos)
-        Dim flag As Boolean = False
-        For Each screen1 As System.Windows.Forms.Screen In System.Windows.Forms.Screen.AllScreens
-            If screen1.Bounds.Contains(pt) Then flag = True
+        Dim OnScreen As Boolean = False
+        For Each Scr As System.Windows.Forms.Screen In System.Windows.Forms.Screen.AllScreens
+            If Scr.Bounds.Contains(pt) Then OnScreen = True
         Next
-        If Not flag Then xPos = 0 : yPos = 0
+        If Not OnScreen Then xPos = 0 : yPos = 0
 
     End Sub
 
