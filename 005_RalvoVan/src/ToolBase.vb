@@ -273,8 +273,6 @@ Module ToolBase
     ''' </summary>
     Friend Function GetLanguageSource(ByVal Startpath As String) As String
 
-        Dim RetPath As String = ""
-
         Dim Ini As IO.DirectoryInfo = New IO.DirectoryInfo(Startpath)
 
         Dim LangPath As String
@@ -287,10 +285,9 @@ Module ToolBase
 
         LangPath = LangPath + "\Languages"
 
-        RetPath = LangPath
         Ini = Nothing
 
-        Return RetPath
+        Return LangPath
 
     End Function
 
