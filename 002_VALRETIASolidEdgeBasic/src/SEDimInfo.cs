@@ -94,7 +94,7 @@ namespace VALRETIA.SolidEdge.Basic
                 if (this._IsDimAngular)
                 {
                     // Radians to degrees, so 1.5707963267948966 becomes 90.
-                    this._Value = (180.0 * SEDim.Value) / 3.1415926535897931;
+                    this._Value = (180.0 * SEDim.Value) / Math.PI;
                 }
                 else
                 {
