@@ -250,7 +250,7 @@ namespace VALRETIA.SolidEdge.Basic
 
                 // A fraction joins the two text parts, so "1" and "2" become "1/2". Otherwise only
                 // the first part is used.
-                if (ret && IsFraction != false)
+                if (ret && IsFraction)
                     DimDisplayValue = ValPart1 + "/" + ValPart3;
                 else
                     DimDisplayValue = ValPart1;
