@@ -120,7 +120,7 @@ namespace VALRETIA.SolidEdge.Basic
         public static bool GetDimTolerances(SolidEdgeFrameworkSupport_VALRETIA.Dimension SEDim, string ClassesFile, bool UnitTolerances, out double ReturnValue, out string TolClass, out double UpperTol, out double LowerTol)
         {
             #region Variablendeklaration
-            bool success = false, InCorrect = false;
+            bool useStandardFit = false, InCorrect = false;
             string TolHi = "", TolLo = "";
             double TolHiVal, TolLoVal, plusiso;
             SEClassFits sefits = null;
@@ -137,8 +137,8 @@ namespace VALRETIA.SolidEdge.Basic
             plusiso = ReturnValue * 1000;
 
             // erst abfrage ob tolma einer qualitaet sind
-            success = SEDim.UseStandardLimitAndFitTolerance;
-            if (success)
+            useStandardFit = SEDim.UseStandardLimitAndFitTolerance;
+            if (useStandardFit)
             {
                 if (SEDim.DisplayType == DimDispTypeConstants.igLimits || SEDim.DisplayType == DimDispTypeConstants.igTolerance
                     || SEDim.DisplayType == DimDispTypeConstants.igClassAndLimits || SEDim.DisplayType == DimDispTypeConstants.igClassAndTolerance 
@@ -204,10 +204,10 @@ namespace VALRETIA.SolidEdge.Basic
 
             if (!InCorrect)
             {
-                if (success || (!success && SEDim.DisplayType == DimDispTypeConstants.igClassAndTolerance))
+                if (useStandardFit || (!useStandardFit && SEDim.DisplayType == DimDispTypeConstants.igClassAndTolerance))
                 {
                     TolClass = SEDim.PrimaryToleranceSymbol;
-                    if (success && (SEDim.DisplayType == DimDispTypeConstants.igClassAndTolerance || SEDim.DisplayType == DimDispTypeConstants.igClassAndLimits))
+                    if (useStandardFit && (SEDim.DisplayType == DimDispTypeConstants.igClassAndTolerance || SEDim.DisplayType == DimDispTypeConstants.igClassAndLimits))
                     {
                         // When the value read is more than half the nominal, it is taken to be an
                         // absolute limit rather than a deviation, so the nominal is subtracted.
