@@ -4,8 +4,7 @@ using System.IO;
 namespace VALRETIA.SolidEdge.Basic
 {
     /// <summary>
-    /// Reads the upper and lower deviation of a fit class from the fits table (moved here from
-    /// 003_SyvoVel/src/SE_Dimensions.cs, so that SEDimTolInfo and CamMod share it).
+    /// Reads the upper and lower deviation of a fit class from the fits table (for SEDimTolInfo).
     /// </summary>
     public class SEClassFits
     {
