@@ -10,7 +10,7 @@ namespace SyvoVel
     /// Keyed by dimension name. A second dimension with the same name makes Add throw; the per-item
     /// catch swallows that, so only the first one is kept.
     /// </summary>
-    internal class DimDictionay : Dictionary<string,SECompDimTolInfo>
+    internal class DimDictionary : Dictionary<string,SECompDimTolInfo>
     {
         private int _ProcessOption;
 

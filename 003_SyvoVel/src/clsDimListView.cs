@@ -9,7 +9,7 @@ using SolidEdgePart_VALRETIA;
 namespace SyvoVel
 {
     /// <summary>
-    /// Verbindet die Bemaßungsdaten (DimDictionay) mit der ListView von frmMain: eine Zeile je Maß,
+    /// Verbindet die Bemaßungsdaten (DimDictionary) mit der ListView von frmMain: eine Zeile je Maß,
     /// Spalten wie in frmMain_Load benannt (0 leer, 1 Name, 2 Wert, 3 Klasse, 4 obere, 5 untere
     /// Toleranz, 6 Rechenoption, 7 Rechenwert, 8 System Name). Die Schriftfarbe sagt
     /// ToolBase.DoCalculate, welche Zeilen gerechnet werden: grün ein treibendes Maß mit Toleranz,
@@ -57,7 +57,7 @@ namespace SyvoVel
         /// <summary>
         /// Eine Zeile je Maß des Dictionary; Maße ohne Toleranz und Passung nur mit ShowAllDims.
         /// </summary>
-        internal void FillDimInfoToList(DimDictionay DimList, SolidEdgeFramework_VALRETIA.Application SEAppl)
+        internal void FillDimInfoToList(DimDictionary DimList, SolidEdgeFramework_VALRETIA.Application SEAppl)
         {
             m_SEAppl = SEAppl;
             ListView.BeginUpdate();
@@ -162,7 +162,7 @@ namespace SyvoVel
             else
             {
                 UnitsOfMeasure UOM = ((SolidEdgeDocument)m_SEAppl.ActiveDocument).UnitsOfMeasure;
-                Item.SubItems[7].Text = DimDictionay.ConvertDoubleToLength(UOM, Value / 1000.0, Decimals, ShowUnits);
+                Item.SubItems[7].Text = DimDictionary.ConvertDoubleToLength(UOM, Value / 1000.0, Decimals, ShowUnits);
             }
         }
 

@@ -18,7 +18,7 @@ namespace SyvoVel {
 		private int LeftDelta;
 
 		internal clsDimListView DimListView = new clsDimListView();	// ListView mit den Bemassungsdaten
-		internal DimDictionay DimList = new DimDictionay();			// Dictionary mit den Bemassungsdaten
+		internal DimDictionary DimList = new DimDictionary();			// Dictionary mit den Bemassungsdaten
 
 		public frmMain() {
 			InitializeComponent();
