@@ -104,7 +104,7 @@ namespace SyvoVel
             ToolBase.ReleaseCOM(PartDoc);
         }
 
-        internal static double ConvertLegthToDouble(UnitsOfMeasure UOM, string ValueString)
+        internal static double ConvertLengthToDouble(UnitsOfMeasure UOM, string ValueString)
         {
             short Type = (short)SolidEdgeConstants_VALRETIA.UnitTypeConstants.igUnitDistance;
             double value = (double)UOM.ParseUnit(Type, ValueString);

@@ -215,7 +215,7 @@ namespace SyvoVel
             }
             return true;        // besser immer true - sonst gibt es zu viel Ausgabe
         }
-        public static double ConvertLegthToDouble(SolidEdgeFramework_VALRETIA.UnitsOfMeasure UOM, string ValueString)
+        public static double ConvertLengthToDouble(SolidEdgeFramework_VALRETIA.UnitsOfMeasure UOM, string ValueString)
         {
             int UnitType = (int)SolidEdgeConstants_VALRETIA.UnitTypeConstants.igUnitDistance;
             double RetVal = (double)UOM.ParseUnit(UnitType, ValueString);
