@@ -25,7 +25,7 @@ namespace SyvoVel
             {
                 // Only 0, 1 and 2 are kept; anything else becomes 0. With 0, ReadPartDims queries
                 // nothing.
-                if (value > 2 || value < 0) { _ProcessOption = (int)0; }
+                if (value > 2 || value < 0) { _ProcessOption = 0; }
                 else { _ProcessOption = value;}
             }
         }

@@ -54,7 +54,7 @@ namespace SyvoVel
             // reached afterwards.
             if(m_SECommand != null)
             {
-                ((SolidEdgeFramework_VALRETIA.DISECommand)m_SECommand).Done = true;
+                m_SECommand.Done = true;
             }
             
             ToolBase.ReleaseCOM(m_SECommand);

@@ -266,7 +266,7 @@ namespace SyvoVel {
 			} else {
 				// Docked: the limit is the Solid Edge window size instead of the screen.
 				if(MyUserOptions.Config.Top > _SEAppl.Height) {
-					MyUserOptions.Config.Top = (int)(_SEAppl.Height / 2);
+					MyUserOptions.Config.Top = _SEAppl.Height / 2;
 					FlagChanged = true;
 				}
 				if(MyUserOptions.Config.Left > _SEAppl.Width) {
@@ -595,7 +595,7 @@ namespace SyvoVel {
 				qRibbonFloat.ToolTipText = "Dialog an Solid Edge Fenster binden";
 				// A parent handle of 0 detaches the window from Solid Edge so it floats on the
 				// desktop.
-				ToolBase.SetParent((IntPtr)this.Handle, (IntPtr)0);
+				ToolBase.SetParent(this.Handle, (IntPtr)0);
 				this.Top = MyUserOptions.Config.Top;
 				this.Left = MyUserOptions.Config.Left;
 
@@ -608,7 +608,7 @@ namespace SyvoVel {
 				if(this._SEAppl != null) {
 					// Set parent to SE window
 
-					ToolBase.SetParent((IntPtr)this.Handle, (IntPtr)this._SEAppl.hWnd);
+					ToolBase.SetParent(this.Handle, (IntPtr)this._SEAppl.hWnd);
 
 					this.Top = MyUserOptions.Config.Top;
 					this.Left = MyUserOptions.Config.Left;
