@@ -162,7 +162,7 @@ namespace SyvoVel
         /// </summary>
         private void buttonSaveAs_Click(object sender, System.EventArgs e)
         {
-            string org_fullname;
+            string temp_FullName;
             string new_FileName = "";
             string new_FullName;
 
@@ -172,21 +172,21 @@ namespace SyvoVel
             Application.DoEvents();
 
             // --- Name des temporären Dokument
-            org_fullname = BuildTempFileName(m_PartFileName, tbxOutPath.Text);
+            temp_FullName = BuildTempFileName(m_PartFileName, tbxOutPath.Text);
 
             // --- Name des neuen zu erzeugenden TR-Dokumentes
             new_FullName = BuildOutFileFullName(m_PartFileName, tbxOutPath.Text, ref new_FileName);
 
             // --- Ist temporäres Dokument bereits vorhanden
-            if (File.Exists(org_fullname))
+            if (File.Exists(temp_FullName))
             {
                 try
                 {
-                    File.Delete(org_fullname);
+                    File.Delete(temp_FullName);
                 }
                 catch (System.Exception excep)
                 {
-                    MessageBox.Show("Datei kann nicht gelöscht werden\n" + org_fullname + "\n" + excep.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
+                    MessageBox.Show("Datei kann nicht gelöscht werden\n" + temp_FullName + "\n" + excep.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                     this.Visible = true;
                     return;
                 }
@@ -222,7 +222,7 @@ namespace SyvoVel
                 }
             }
             // --- TR-Dokument erzeugen
-            SaveDimListView.SetNewDimValuesToTradPart(SaveSEApp, m_TradPartDocument, SaveStatusStrip, org_fullname, new_FullName, userOptions.Config.ResultDecimals, rtbComment.Enabled, rtbComment.Text);
+            SaveDimListView.SetNewDimValuesToTradPart(SaveSEApp, m_TradPartDocument, SaveStatusStrip, temp_FullName, new_FullName, userOptions.Config.ResultDecimals, rtbComment.Enabled, rtbComment.Text);
             this.Visible = true;
         }
 
