@@ -55,7 +55,7 @@ Friend Module TolTabelle
             ' wobei sowohl die Anzahl an Spalten als auch deren Bez. in den sprachspez. Dateien
             ' definiert wird...
             '-----------------------------------------------------------------------
-            .LayerName = "Passmaß"
+            .LayerName = TABLE_LAYER_NAME
             ' Header i gets the text with key "Table.Header(i+1)". The five columns are value,
             ' deviation, upper, lower and limits, in that order everywhere below.
             .ColumnCount = 5
