@@ -400,7 +400,7 @@ _Exit:
     ''' <param name="PasTabAttr"></param>
     ''' <param name="HeaderTexts"></param>
     ''' <remarks></remarks>
-    Sub CorrectColWiths(PasTabAttr As TolTableProperties, HeaderTexts As List(Of String))
+    Sub CorrectColWidths(PasTabAttr As TolTableProperties, HeaderTexts As List(Of String))
         PasTabAttr.BreiteMass = CorrectColWidth(PasTabAttr, HeaderTexts(0), PasTabAttr.BreiteMass)
         PasTabAttr.BreiteAbmass = CorrectColWidth(PasTabAttr, HeaderTexts(1), PasTabAttr.BreiteAbmass)
         PasTabAttr.BreiteHoechstmass = CorrectColWidth(PasTabAttr, HeaderTexts(2), PasTabAttr.BreiteHoechstmass)

@@ -475,7 +475,7 @@ Friend Class Command0Steps
                             TmpTab = TCInfo.Parent.Options.UserTableAttributes.ShallowCopy
                         End If
                         '   might come from a dialog
-                        TolTabelle.CorrectColWiths(TmpTab, TCInfo.Parent.SETable.HeaderTexts)
+                        TolTabelle.CorrectColWidths(TmpTab, TCInfo.Parent.SETable.HeaderTexts)
                         TolTabelle.CorrectRowHeight(TmpTab)
                         TolTabelle.SavePassTabAttributes(TmpTab, False)
                     Else
@@ -556,7 +556,7 @@ Friend Class Command1Steps
                             TabAttributes = TCInfo.Parent.Options.UserTableAttributes.ShallowCopy
                         End If
                         '   the attributes might come from a dialog
-                        TolTabelle.CorrectColWiths(TabAttributes, TCInfo.Parent.SETable.HeaderTexts)
+                        TolTabelle.CorrectColWidths(TabAttributes, TCInfo.Parent.SETable.HeaderTexts)
                         TolTabelle.CorrectRowHeight(TabAttributes)
                         ' _TabAttributes is the backing field of TabAttributes.
                         TCInfo.Parent.Options.UserTableAttributes = _TabAttributes.ShallowCopy
