@@ -180,7 +180,7 @@ Friend Module TolTabelle
         Dim _Doc As DraftDocument
         Dim _Sheet As Sheet
         Dim _SheetSetup As SheetSetup = Nothing
-        Dim NLSIndex As Integer
+        Dim RC As Integer
         Dim Result As String = ""
 
         Try
@@ -196,11 +196,11 @@ Friend Module TolTabelle
         End Try
 
         With TCmd.NLS
-            Result &= .GetNLString("FormMainTab1.Dimensions", NLSIndex)
+            Result &= .GetNLString("FormMainTab1.Dimensions", RC)
 
             If _SheetSetup IsNot Nothing Then
-                Result &= vbLf & .GetNLString("FormMainTab1.SheetHeight", NLSIndex, {FormatLength(_SheetSetup.SheetHeight)})
-                Result &= vbLf & .GetNLString("FormMainTab1.SheetWidth", NLSIndex, {FormatLength(_SheetSetup.SheetWidth)})
+                Result &= vbLf & .GetNLString("FormMainTab1.SheetHeight", RC, {FormatLength(_SheetSetup.SheetHeight)})
+                Result &= vbLf & .GetNLString("FormMainTab1.SheetWidth", RC, {FormatLength(_SheetSetup.SheetWidth)})
             End If
         End With
 
@@ -423,7 +423,7 @@ _Exit:
         Dim dim1 As SolidEdgeFrameworkSupport_VALRETIA.Dimension
         Dim dims As SolidEdgeFrameworkSupport_VALRETIA.Dimensions = Nothing
         Dim dimIndex As Integer
-        Dim NLSIndex As Integer
+        Dim RC As Integer
         Dim _ErrorText As String
         Dim _strBuilder As StringBuilder
 
@@ -455,7 +455,7 @@ _Exit:
             SEDimInfo.ShowTrailingZeros = True
 
 _FehlerAnzeigen:
-            _ErrorText = TCmd.NLS.GetNLString("MessageText.ConvertErrorDim", NLSIndex)
+            _ErrorText = TCmd.NLS.GetNLString("MessageText.ConvertErrorDim", RC)
             _strBuilder = New StringBuilder
 
             ' The COM collection is 1-based.
