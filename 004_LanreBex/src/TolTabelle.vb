@@ -65,14 +65,11 @@ Friend Module TolTabelle
             Next
             '-----------------------------------------------------------------------
 
-            Dim _Sheet As Sheet
-            _Sheet = _Doc.ActiveSheet
-
-            _CurrentSheet = _Sheet
+            _CurrentSheet = _Doc.ActiveSheet
 
             ' Caches whether a table is already drawn on this sheet. Delete_PasTab,
             ' PasTab_Zeichnen and ReleaseObjects reset it.
-            IsTableOnSheet = .TableOnSheet(_Sheet)
+            IsTableOnSheet = .TableOnSheet(_CurrentSheet)
 
         End With
 
@@ -602,9 +599,6 @@ _FehlerAnzeigen:
 
         ' When auto-docking, the table size from PrepareTable decides where it fits.
         If TabAttributes.AutoAlign Then
-            Dim RightX As Double = 0
-            Dim BottomY As Double = 0
-
             AutoDoc.GetAutoDockPosition(ThisSheet, TabAttributes, LeftX, TopY, TCmd.SETable(DimCount), TCmd.SETable.Width)
         Else
             '*** relative Position - Top-Left-Corner
@@ -756,9 +750,7 @@ _FehlerAnzeigen:
 
     Public Function ParseLength(ByVal Text As String) As Double
         Try
-            Dim TempValue As Double = 0.0
-            TempValue = _UOMmm.ParseUnit(SolidEdgeConstants_VALRETIA.UnitTypeConstants.igUnitDistance, Text)
-            Return TempValue
+            Return _UOMmm.ParseUnit(SolidEdgeConstants_VALRETIA.UnitTypeConstants.igUnitDistance, Text)
         Catch ex As Exception
             ' Unparseable text yields 0, which callers cannot tell apart from a real zero length.
             Return 0
