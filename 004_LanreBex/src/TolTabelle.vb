@@ -470,7 +470,7 @@ _FehlerAnzeigen:
                         If di.HasClass Then
                             TolList.Add(di)
                             If di IsNot Nothing AndAlso di.HasHoleShaftClass Then
-                                di = New VALRETIA.SolidEdge.Basic.SEDimTolInfo(dim1, True, VALRETIA.SolidEdge.Basic.SEDimTolInfo.ToleranceClassReadMode.ReadEquivalent)
+                                di = New SEDimTolInfo(dim1, True, SEDimTolInfo.ToleranceClassReadMode.ReadEquivalent)
                                 TolList.Add(di)
                             End If
                         End If
@@ -480,7 +480,7 @@ _FehlerAnzeigen:
                             _strBuilder.AppendLine(_ErrorText & " <" & di.DimValueDisplayed & ">")
                             TolList.Add(di)
                             If di IsNot Nothing AndAlso di.HasHoleShaftClass Then
-                                di = New VALRETIA.SolidEdge.Basic.SEDimTolInfo(dim1, True, VALRETIA.SolidEdge.Basic.SEDimTolInfo.ToleranceClassReadMode.ReadEquivalent)
+                                di = New SEDimTolInfo(dim1, True, SEDimTolInfo.ToleranceClassReadMode.ReadEquivalent)
                                 TolList.Add(di)
                             End If
                         End If
