@@ -9,7 +9,7 @@ Public Class Area2D
     Private _areadefined As Boolean
     Private _XMin As Double, _XMax As Double
     Private _YMin As Double, _YMax As Double
-    Private Shared _CompTolerance As Double = 0.0000001
+    Private Shared _CompTolerance As Double = GeometryConstants.DEF_TOL
 
     Public Sub New()
         _areadefined = False
@@ -62,7 +62,7 @@ Public Class Area2D
             ' Zero restores the default 1e-7 and a negative value is taken as its absolute value.
             ' The value is shared by all Area2D instances.
             If Value = 0 Then
-                _CompTolerance = 0.0000001
+                _CompTolerance = GeometryConstants.DEF_TOL
             Else
                 _CompTolerance = System.Math.Abs(Value)
             End If

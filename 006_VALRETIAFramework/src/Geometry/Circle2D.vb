@@ -16,7 +16,7 @@ Public Class Circle2D
     ''' <summary>
     ''' This tolerance is separate from Point2D's, which Center equality uses.
     ''' </summary>
-    Private Shared _CompTolerance As Double = 0.0000001
+    Private Shared _CompTolerance As Double = GeometryConstants.DEF_TOL
 
     ''' <summary>
     ''' Constructor without parameter creates Circle around origin with radius 1
@@ -69,7 +69,7 @@ Public Class Circle2D
         End Get
         Set(ByVal Value As Double)
             If Value = 0 Then
-                _CompTolerance = 0.0000001
+                _CompTolerance = GeometryConstants.DEF_TOL
             Else
                 _CompTolerance = System.Math.Abs(Value)
             End If

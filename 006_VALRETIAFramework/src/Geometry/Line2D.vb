@@ -17,7 +17,7 @@ Public Class Line2D
     ''' True when N and V have length 1, so c is the signed distance from the origin.
     ''' </summary>
     Private Normalized As Boolean
-    Private Shared _CompTolerance As Double = 0.0000001
+    Private Shared _CompTolerance As Double = GeometryConstants.DEF_TOL
 
 #Region "Constructor"
     Public Sub New()
@@ -55,7 +55,7 @@ Public Class Line2D
         End Get
         Set(ByVal Value As Double)
             If Value = 0 Then
-                _CompTolerance = 0.0000001
+                _CompTolerance = GeometryConstants.DEF_TOL
             Else
                 _CompTolerance = System.Math.Abs(Value)
             End If

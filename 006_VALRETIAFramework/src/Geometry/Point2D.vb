@@ -15,7 +15,7 @@ Public Class Point2D
     ''' <summary>
     ''' Shared by all points. Equality and LineAngle use it.
     ''' </summary>
-    Private Shared _CompTolerance As Double = 0.0000001
+    Private Shared _CompTolerance As Double = GeometryConstants.DEF_TOL
 
     ''' <summary>
     ''' Constructor with default values (0.0,0.0)
@@ -61,7 +61,7 @@ Public Class Point2D
         End Get
         Set(ByVal Value As Double)
             If Value = 0 Then
-                _CompTolerance = 0.0000001
+                _CompTolerance = GeometryConstants.DEF_TOL
             Else
                 _CompTolerance = System.Math.Abs(Value)
             End If
