@@ -214,7 +214,7 @@ Public Class Point2D
     End Function
 
     Public Function ParameterOfPointOnLineFromPointToPoint(ByRef Q As Point2D, ByRef R As Point2D) As Double
-        Dim test As Boolean
+        Dim useX As Boolean
         Dim t As Point2D
         Dim dl As Double
         Dim a1 As Double, aq As Double, ar As Double
@@ -223,8 +223,8 @@ Public Class Point2D
         ' Measures along the axis with the larger extent of Q to R, to avoid dividing by a small
         ' difference. Only that one coordinate is checked, so the point is assumed to lie on the
         ' line.
-        test = (System.Math.Abs(t.x) >= System.Math.Abs(t.y))
-        If test Then
+        useX = (System.Math.Abs(t.x) >= System.Math.Abs(t.y))
+        If useX Then
             a1 = Me.x
             aq = Q.x
             ar = R.x
