@@ -177,7 +177,6 @@ Public Class Line2D
         Return PointOnLineNearestPoint(pPoint)
     End Function
     Public Function PointIntersectWithLine(ByVal m As Line2D) As Point2D
-        Dim pPoint As Point2D = New Point2D(0.0, 0.0)
         Dim dTemp As Double
         dTemp = N * m.V
 
@@ -190,8 +189,7 @@ Public Class Line2D
         ' Solves N·(m.U - t·m.V) + c = 0 for t.
         dTemp = (N * m.U + dC) / dTemp
 
-        pPoint = m.pU - m.pV * dTemp
-        Return pPoint
+        Return m.pU - m.pV * dTemp
     End Function
     Public Function PerpendicularLineThroughPoint(ByRef p As Point2D) As Line2D
         Dim pOnLine As Point2D = PointOnLineNearestPoint(p)
