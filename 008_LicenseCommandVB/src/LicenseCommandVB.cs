@@ -57,11 +57,11 @@ namespace LicenseCommandVB {
                         VALRETIATools_Licenses fileLics = new VALRETIATools_Licenses();
                         fileLics.ReadAllLicenses(m_CurrentSEVersion);
                         if (ErrMsg == "" && myTools != null) {
-                            string LiteralsFileName = "";
-                            string sOut = "";
-                            bool flag = false;
-                            System.Console.WriteLine("Language:    " + SEAddinToolInfo.GetLanguage(ref LiteralsFileName));
-                            System.Console.WriteLine("Global Path: " + SEAddinToolInfo.GetGlobalPath(m_CurrentSEVersion, "?", ref sOut, ref flag));
+                            string langSource = "";
+                            string keptPath = "";
+                            bool folderExists = false;
+                            System.Console.WriteLine("Language:    " + SEAddinToolInfo.GetLanguage(ref langSource));
+                            System.Console.WriteLine("Global Path: " + SEAddinToolInfo.GetGlobalPath(m_CurrentSEVersion, "?", ref keptPath, ref folderExists));
                             System.Console.WriteLine("Found " + myTools.Count.ToString() + " SE Tools");
                             System.Console.WriteLine(LicenseHeaderString(fileLics));
                             if (fileLics == null) {
