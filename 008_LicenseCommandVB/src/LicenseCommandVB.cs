@@ -88,7 +88,7 @@ namespace LicenseCommandVB {
                         System.Console.WriteLine(cp.GetHelp());
                     } else {
                         System.Console.WriteLine("Set VALRETIA SE Tools Licenses");
-                        System.Console.WriteLine("LicenseFile = " + LicenseFile.ToString());
+                        System.Console.WriteLine("LicenseFile = " + LicenseFile);
                         try {
                             System.IO.FileInfo fInfo = new System.IO.FileInfo(LicenseFile);
                             if (fInfo.Exists) {
@@ -152,7 +152,6 @@ namespace LicenseCommandVB {
         }
 
         private static string LicenseLineString(int Idx, ref VALRETIATools_Licenses thisLics, SEAddinTools myTools) {
-            string retStr;
             string strTools = "";
             VALRETIATools_Licenses.tLicense thisLic = thisLics[Idx];
             if (!string.IsNullOrEmpty(thisLic.LicName)) {
@@ -179,8 +178,7 @@ namespace LicenseCommandVB {
                         }
                     }
                 } catch (System.Exception ex) {
-                    retStr = "Exception: " + ex.Message;
-                    return retStr;
+                    return "Exception: " + ex.Message;
                 }
             }
             return strTools;
