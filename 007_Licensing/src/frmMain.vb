@@ -41,11 +41,11 @@ Public Class frmMain
         Dim TempString As String = ""
 
         Dim StartLang As String = Globalization.CultureInfo.CurrentUICulture.Name
-        Dim SEVersion As String = ""
+        Dim LangSource As String = ""
         Dim ConfirmFolder As Boolean
-        Dim SimpleLangPath As String = ""
+        Dim KeptPath As String = ""
 
-        StartLang = SEAddinToolInfo.GetLanguage(SEVersion)
+        StartLang = SEAddinToolInfo.GetLanguage(LangSource)
         MyNLS = New NLS
         MyNLS.AppName = My.Application.Info.AssemblyName
         MyNLS.LangFilePath = My.Application.Info.DirectoryPath & "\Languages"
@@ -59,7 +59,7 @@ Public Class frmMain
         DefaultGlobalPreferencesPath = My.Application.Info.DirectoryPath & "\Preferences"
         GlobalPreferencePath = SEAddinToolInfo.GetGlobalPath(m_CurrentSEVersion, _
                                                              DefaultGlobalPreferencesPath, _
-                                                             SimpleLangPath, ConfirmFolder)
+                                                             KeptPath, ConfirmFolder)
         txtGlobalPref.Text = GlobalPreferencePath
 
         ' Without a remembered folder the dialog starts in My Documents.
