@@ -101,8 +101,8 @@ Public Class frmMain
             Case Windows.Forms.DialogResult.Cancel
 
             Case Windows.Forms.DialogResult.OK
-                txtInputFile.Text = OpenFileDialog.FileName.ToString
-                OpenLicenseFile(OpenFileDialog.FileName.ToString)
+                txtInputFile.Text = OpenFileDialog.FileName
+                OpenLicenseFile(OpenFileDialog.FileName)
                 btnSave.Focus()
                 ' Only the folder is remembered, under HKCU, so the next dialog opens there.
                 Registry.SetValue(REG_KEY_USER_TOOLS_BASE, REG_VAL_LICFILEPATH, System.IO.Directory.GetParent(OpenFileDialog.FileName).FullName)
