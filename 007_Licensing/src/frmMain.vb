@@ -755,7 +755,7 @@ Public Class frmMain
         Dim i As Integer
         Dim exx As Exception
         Dim ContainsTool As Boolean
-        Dim m_ToolInfo As SEAddinToolInfo
+        Dim ToolInfo As SEAddinToolInfo
         Dim InfoStrings() As String
         Dim exU As Exception
         Dim c As Integer
@@ -937,15 +937,15 @@ Public Class frmMain
             ' most 101 free tools appear.
             For c = 100 To 200
                 If Not m_Tools.ContainsKey(c) Then Exit For
-                m_ToolInfo = m_Tools.Item(c)
-                newX = New System.Windows.Forms.ListViewItem(m_ToolInfo.ToolName)
+                ToolInfo = m_Tools.Item(c)
+                newX = New System.Windows.Forms.ListViewItem(ToolInfo.ToolName)
                 newX.Tag = c
                 newX.SubItems.Add("-")
-                newX.SubItems.Add(m_ToolInfo.ToolSEVersion.ToString)
+                newX.SubItems.Add(ToolInfo.ToolSEVersion.ToString)
                 newX.Checked = m_Tools.Item(c).Enabled
                 newX.BackColor = System.Drawing.Color.LightGreen
-                newX.ToolTipText = m_ToolInfo.VersionString
-                newX.SubItems.Add(m_ToolInfo.AssName)
+                newX.ToolTipText = ToolInfo.VersionString
+                newX.SubItems.Add(ToolInfo.AssName)
                 ' A free tool with version 0 fits any SE version.
                 If (m_CurrentSEVersion = m_Tools.Item(c).ToolSEVersion) Or m_Tools.Item(c).ToolSEVersion = 0 Then
                     newX.Checked = m_Tools.Item(c).Enabled
@@ -954,7 +954,7 @@ Public Class frmMain
                     newX.ForeColor = Color.Red
                 End If
                 lvwProducts.Items.Add(newX)
-                m_ToolInfo = Nothing
+                ToolInfo = Nothing
             Next
 
         Else
